@@ -119,7 +119,7 @@ Public Class IconEdit
                 If Not icon Is Nothing Then
                     ' The cache file is named only after the program's base name, so \a\app.exe
                     ' and \b\app.exe both write app.png in the cache folder.
-                    filename = Config.DirIconsCache & "\" & FilenameNoExt & ".png"
+                    filename = IO.Path.Combine(Config.DirIconsCache, FilenameNoExt & ".png")
                     icon.Save(filename, Drawing.Imaging.ImageFormat.Png)
                     ' The bitmap is already saved to disk, so it is released here and only the
                     ' path is kept.

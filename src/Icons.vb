@@ -118,9 +118,9 @@ Partial Public Class Icons
                 ' of radius TextHeight/2. For example, text 60x14 with BackText gives height 16
                 ' and width 60 + 16 + 2 = 78.
                 If BackTextRounded Then
-                    .BitmapName = New Bitmap(TextSize.Width + TextHeight + (2 / Config.DimScale), TextHeight)
+                    .BitmapName = New Bitmap(CInt(TextSize.Width + TextHeight + (2 / Config.DimScale)), TextHeight)
                 Else
-                    .BitmapName = New Bitmap(TextSize.Width + (2 / Config.DimScale), TextHeight)
+                    .BitmapName = New Bitmap(CInt(TextSize.Width + (2 / Config.DimScale)), TextHeight)
                 End If
 
                 Using g As Graphics = Graphics.FromImage(.BitmapName)

@@ -512,8 +512,8 @@ Module Utility
     Public Sub TextSubRect(ByRef g As Graphics, ByVal Brs As SolidBrush, ByVal Pos As Point, ByVal Width As Integer, ByVal Height As Integer)
         Dim rect As New Rectangle(Pos.X, Pos.Y, Width, Height)
 
-        g.FillEllipse(Brs, rect.Left - (Height / 2), rect.Y, Height, Height - 1)
-        g.FillEllipse(Brs, rect.Right - (Height / 2), rect.Y, Height, Height - 1)
+        g.FillEllipse(Brs, CInt(rect.Left - (Height / 2)), rect.Y, Height, Height - 1)
+        g.FillEllipse(Brs, CInt(rect.Right - (Height / 2)), rect.Y, Height, Height - 1)
         g.FillRectangle(Brs, rect)
     End Sub
 
