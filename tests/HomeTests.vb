@@ -120,4 +120,22 @@ Public Class HomeTests
         Assert.Equal(Color.Red.ToArgb, Window.HomePage.HomeBmp.GetPixel(300, 2).ToArgb)
         Assert.Equal("False", New drateTix2Library.Settings(IO.Path.Combine(AppDir, "Settings.xml")).GetSetting("HomeShowBackTop"))
     End Sub
+    <Fact>
+    Public Sub AboutTapsOnTheDonateAndTheExitAreas()
+        WhenShown("About", Sub(f As Form)
+                               ' Taps count once the fade-in is over.
+                               For i As Integer = 1 To 20
+                                   Application.DoEvents() : Threading.Thread.Sleep(40)
+                               Next
+                               For Each Punto As Point In {New Point(240, 500), New Point(440, 40)}
+                                   Cursor.Position = Punto
+                                   GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, New Object() {EventArgs.Empty})
+                               Next
+                           End Sub)
+        jalveTo.Config.Link = String.Empty
+        Tap(360, 620) : Tap(360, 525)
+        Assert.StartsWith("https://www.paypal.com/", jalveTo.Config.Link)
+        Assert.DoesNotContain(Application.OpenForms.Cast(Of Form), Function(f) TypeOf f Is jalveTo.About)
+        jalveTo.Config.OpenAnim = False
+    End Sub
 End Class
