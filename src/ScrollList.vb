@@ -391,8 +391,9 @@ Public Class ScrollList
                 End If
                 Dim DirList As String() = System.IO.Directory.GetDirectories(PathFiles)
                 For Each Dire As String In DirList
-                    ' Mono lists the root "\" as "\/name", a path it then refuses: "\name" is kept.
-                    Dim m As New MyFile(1, Dire.Replace("\/", "\"))
+                    ' Mono lists paths with "/" as their last separator ("\/name", "\tmp/a"): "\name"
+                    ' and "\tmp\a" are kept, so FullPath, the path line and GetParentDir agree.
+                    Dim m As New MyFile(1, Dire.Replace("\/", "\").Replace("/", "\"))
                     m.Icon = bmpDir
                     ListRows.Add("1|" & Dire, m)
                 Next
@@ -417,7 +418,7 @@ Public Class ScrollList
                     For Each Fil As String In FilesList
                         If System.IO.Path.GetExtension(Fil) <> String.Empty Then
                             If ShowExts = String.Empty = True Or ShowExts.IndexOf(System.IO.Path.GetExtension(Fil).ToLower) >= 0 Then
-                                Dim m As New MyFile(2, Fil.Replace("\/", "\"))
+                                Dim m As New MyFile(2, Fil.Replace("\/", "\").Replace("/", "\"))
                                 SetIcon(m)
                                 ListRows.Add("2|" & Fil, m)
                             End If

@@ -25,10 +25,23 @@ Public Class AddTests
         Window.AddList.CreateList("Files", Dir)
         Tap(240, 230)
         Tap(180, 60) : Tap(240, 110)
-        Assert.Equal(New String() {"File: " & IO.Path.Combine(Dir, "a.sh"), "Contact: Rossi Mario|333111"}, Window.AddList.AddedRows.ToArray)
+        Assert.Equal(New String() {"File: " & IO.Path.Combine(Dir, "a.sh").Replace("/", "\"), "Contact: Rossi Mario|333111"}, Window.AddList.AddedRows.ToArray)
 
         Tap(420, 60) : Tap(240, 110)
         Assert.Equal(New String() {"Contact: Rossi Mario|333111"}, Window.AddList.AddedRows.ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub AFolderTwoLevelsBelowTheRootListsItsParentAsUp()
+        OpenPicker()
+        ' From the root the picker opens at, the folders are opened as a tap on their row does.
+        For Each Folder As String In New String() {IO.Path.GetFileName(IO.Path.GetDirectoryName(Dir)), IO.Path.GetFileName(Dir)}
+            Dim Rows As SortedList(Of String, Object) = Field(Window.AddList, "ListRows")
+            Window.AddList.CreateList("Files", Rows.Values.First(Function(r) r.Type = 1 AndAlso r.Name = Folder).FullPath)
+        Next
+        Dim Up As Object = CType(Field(Window.AddList, "ListRows"), SortedList(Of String, Object)).Values.FirstOrDefault(Function(r) r.Name = "..")
+        Assert.NotNull(Up)
+        Assert.Equal(IO.Path.GetDirectoryName(Dir).Replace("/", "\"), Up.FullPath)
     End Sub
 
     <Fact>
