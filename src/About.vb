@@ -31,7 +31,9 @@ Public Class About
     End Sub
 
     Private Sub About_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        BackBmp = CType((Utility.GetScreenshot(Me.CreateGraphics, Screen.PrimaryScreen.Bounds)).Clone, Bitmap)
+        Using g As Graphics = Me.CreateGraphics
+            BackBmp = CType((Utility.GetScreenshot(g, Screen.PrimaryScreen.Bounds)).Clone, Bitmap)
+        End Using
         AboutBmp = CType((My.Resources.AboutBmp).Clone, Bitmap)
 
         ' FadeIn drops by 20 on every 40 ms tick: 255, 235 ... 15, then -5, which the next tick
@@ -57,6 +59,7 @@ Public Class About
             Dim FntHomeVers As Font = New Font(Config.FontName, 12, FontStyle.Bold)
             Dim Size As Size = g.MeasureString("Version " & Config.VersionProgram, FntHomeVers).ToSize
             Utility.WriteShadowText(g, "Version " & Config.VersionProgram, FntHomeVers, Config.brsWhite, Config.brsGray, ((Wdt - Size.Width) / 2), CInt(340.0F / Config.DimScale), 0, CInt(4.0F / Config.DimScale))
+            FntHomeVers.Dispose()
 
             ' FadeOut is tested first, so it wins if both fades are set.
             If FadeOut > 0 Then

@@ -169,7 +169,11 @@ Partial Public Class Home : Implements IDisposable
         If ShowMenu Then
             Config.ia.SetColorKey(BackMenu.GetPixel(0, 0), BackMenu.GetPixel(0, 0))
             g.DrawImage(BackMenu, RectBackMenu, 0, 0, BackMenu.Width, BackMenu.Height, GraphicsUnit.Pixel, Config.ia)
-            If RectSelMenu.IsEmpty = False Then g.DrawRectangle(New Pen(Color.White, 2), RectSelMenu)
+            If RectSelMenu.IsEmpty = False Then
+                Using PenSel As New Pen(Color.White, 2)
+                    g.DrawRectangle(PenSel, RectSelMenu)
+                End Using
+            End If
         End If
     End Sub
 

@@ -114,11 +114,11 @@ Public Class IconEdit
                 Dim icon As Bitmap
                 Dim FilenameNoExt As String = String.Empty
                 Dim filename As String = String.Empty
-                FilenameNoExt = Path.GetFileNameWithoutExtension(IconLink.Text)
+                FilenameNoExt = Path.ChangeExtension(IconLink.Text, Nothing).Replace(":", "_").Replace("\", "_").Replace("/", "_")
                 icon = Utility.FileToBMP(Me.IconLink.Text, True, CInt(Config.SettingsOps.GetSetting("IconWidth")), CInt(Config.SettingsOps.GetSetting("IconHeight")), Nothing, True)
                 If Not icon Is Nothing Then
-                    ' The cache file is named only after the program's base name, so \a\app.exe
-                    ' and \b\app.exe both write app.png in the cache folder.
+                    ' The cache file is named after the program's whole path, so \a\app.exe and
+                    ' \b\app.exe write _a_app.png and _b_app.png in the cache folder.
                     filename = IO.Path.Combine(Config.DirIconsCache, FilenameNoExt & ".png")
                     icon.Save(filename, Drawing.Imaging.ImageFormat.Png)
                     ' The bitmap is already saved to disk, so it is released here and only the

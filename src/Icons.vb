@@ -123,7 +123,7 @@ Partial Public Class Icons
                     .BitmapName = New Bitmap(CInt(TextSize.Width + (2 / Config.DimScale)), TextHeight)
                 End If
 
-                Using g As Graphics = Graphics.FromImage(.BitmapName)
+                Using g As Graphics = Graphics.FromImage(.BitmapName), BrsText As New SolidBrush(IconTextColor)
                     If BackTextRounded Then
                         ' DrawPage keys each label on its top-left pixel, so this fill colour
                         ' becomes transparent.
@@ -133,9 +133,9 @@ Partial Public Class Icons
                         g.Clear(Color.DimGray)
                     End If
                     If BackText Then
-                        Utility.WriteShadowText(g, TextString, FntIcon, New SolidBrush(IconTextColor), BackTextColor, .BitmapName.Width / 2, 0, 0, 2 / Config.DimScale, "Center", "")
+                        Utility.WriteShadowText(g, TextString, FntIcon, BrsText, BackTextColor, .BitmapName.Width / 2, 0, 0, 2 / Config.DimScale, "Center", "")
                     Else
-                        Utility.WriteShadowText(g, TextString, FntIcon, New SolidBrush(IconTextColor), BackTextColor, .BitmapName.Width / 2, 0, 0, 0, "Center", "")
+                        Utility.WriteShadowText(g, TextString, FntIcon, BrsText, BackTextColor, .BitmapName.Width / 2, 0, 0, 0, "Center", "")
                     End If
                 End Using
 
@@ -165,7 +165,8 @@ Partial Public Class Icons
             Else
 
                 Dim Pag As Int32 = ((PageActive - 1) * m_Position.Width) + (-1 * PagePos.X)
-                OffBackX = (Back.Width - m_Position.Width) * (Pag / TotOff)
+                ' With a single page there is no width to spread over, so the background stays at 0.
+                If TotOff > 0 Then OffBackX = (Back.Width - m_Position.Width) * (Pag / TotOff)
 
             End If
 
@@ -247,7 +248,7 @@ Partial Public Class Icons
                 ' finger. Inflate adds 10% on each side, so a 48 px icon grows by 5 px per side
                 ' and becomes 58 px.
                 If MoveActive AndAlso MoveIcon >= 0 Then
-                    Dim RectMove1 As New Rectangle(MovePoint.X - (IconSize.Width / 2), MovePoint.Y - (IconSize.Width / 2), IconSize.Width, IconSize.Height)
+                    Dim RectMove1 As New Rectangle(MovePoint.X - (IconSize.Width / 2), MovePoint.Y - (IconSize.Height / 2), IconSize.Width, IconSize.Height)
                     RectMove1.Inflate(RectMove1.Width * 0.1, RectMove1.Height * 0.1)
 
                     If Config.SettingsOps.Icons.Item(MoveIcon).BitmapImage IsNot Nothing Then
@@ -304,7 +305,9 @@ Partial Public Class Icons
 
             ' RectSelMenu outlines the pressed menu entry. MouseUp clears it.
             If Not RectSelMenu.IsEmpty Then
-                g.DrawRectangle(New Pen(Color.White, 2), RectSelMenu)
+                Using PenSel As New Pen(Color.White, 2)
+                    g.DrawRectangle(PenSel, RectSelMenu)
+                End Using
             End If
         End If
 
@@ -537,8 +540,8 @@ Partial Public Class Icons
         MouseIni = Nothing
 
         ' While the panel is displaced, a release only ends the press.
-        If m_Position.X <> 0 Or m_Position.Y <> 0 Then Exit Sub
         IconClicked = -1
+        If m_Position.X <> 0 Or m_Position.Y <> 0 Then Exit Sub
 
         ' A drag past a third of the width changes page. PagePos.X is rebased onto the new page so
         ' the picture does not jump, and Tick then slides it home. For example, with width 240 a

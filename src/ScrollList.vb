@@ -183,7 +183,7 @@ Public Class ScrollList
                             ' starts right after it. With DimScale 1 and a 32 pixel icon, x is 24.
                             Dim RectI As New Rectangle((80 / Config.DimScale - IconSize.Width) / 2, RectTmp.Top + (RectTmp.Height - IconSize.Height) / 2, IconSize.Width, IconSize.Height)
                             Config.ia.SetColorKey(ItemMyFile.IconTrasp, ItemMyFile.IconTrasp)
-                            g.DrawImage(ItemMyFile.Icon, RectI, 0, 0, ItemMyFile.Icon.Width, ItemMyFile.Icon.Width, GraphicsUnit.Pixel, Config.ia)
+                            g.DrawImage(ItemMyFile.Icon, RectI, 0, 0, ItemMyFile.Icon.Width, ItemMyFile.Icon.Height, GraphicsUnit.Pixel, Config.ia)
                         End If
 
                         Utility.WriteShadowText(g, FileName, FntRow, Config.brsBlack, Config.brsWhite, 80 / Config.DimScale, RectTmp.Top + (RectTmp.Height - SizeSt.Height) / 2, 0, 0)
@@ -293,7 +293,9 @@ Public Class ScrollList
             Dim MovePercent As Integer = NewPosYList * 100 / (ListRows.Count * RowSize.Height - ListRect.Height + LenBar)
             Dim PosYBar As Integer = ListRect.Top + MovePercent * ListRect.Height / 100
             If PosYBar + LenBar > ListRect.Bottom Then PosYBar = ListRect.Bottom - LenBar
-            g.DrawLine(New Pen(Color.Black, 10 / Config.DimScale), m_Position.Width - 2 / Config.DimScale, PosYBar, m_Position.Width - 2 / Config.DimScale, PosYBar + LenBar)
+            Using PenBar As New Pen(Color.Black, 10 / Config.DimScale)
+                g.DrawLine(PenBar, m_Position.Width - 2 / Config.DimScale, PosYBar, m_Position.Width - 2 / Config.DimScale, PosYBar + LenBar)
+            End Using
         End If
 
         If Title <> String.Empty Then

@@ -173,7 +173,7 @@ Module Utility
         If Not (hWnd.Equals(IntPtr.Zero) = True) Then
 
             If visible Then
-                Return SHFullScreen(hWnd, SHFS_HIDESIPBUTTON)
+                Return SHFullScreen(hWnd, SHFS_SHOWSIPBUTTON)
             Else
                 Return SHFullScreen(hWnd, SHFS_HIDESIPBUTTON)
             End If
@@ -378,6 +378,7 @@ Module Utility
             Using g As Graphics = Graphics.FromImage(_Bmp)
                 g.DrawIcon(ico, 0, 0)
             End Using
+            ico.Dispose()
         End If
 
         If Not _Bmp Is Nothing Then
@@ -528,11 +529,12 @@ Module Utility
         Dim Ch As String
 
         For Each Ch In Txt
-            Dim CharBrs As New SolidBrush(Color.Gray)
+            Dim CharBrs As SolidBrush
             If Cnt >= CharLight - NumCharLight And Cnt <= CharLight Then : CharBrs = New SolidBrush(Color.WhiteSmoke)
             ElseIf Cnt = CharLight - NumCharLight - 1 Or Cnt = CharLight + 1 Then : CharBrs = New SolidBrush(Color.LightGray)
             ElseIf Cnt = CharLight - NumCharLight - 2 Or Cnt = CharLight + 2 Then : CharBrs = New SolidBrush(Color.Silver)
             ElseIf Cnt = CharLight - NumCharLight - 3 Or Cnt = CharLight + 3 Then : CharBrs = New SolidBrush(Color.DarkGray)
+            Else : CharBrs = New SolidBrush(Color.Gray)
             End If
 
             ' Spaces advance by a fixed 10/DimScale instead of a measured width.
@@ -541,6 +543,7 @@ Module Utility
             End If
 
             g.DrawString(Ch, Fnt, CharBrs, PosTex.X, PosTex.Y)
+            CharBrs.Dispose()
             PosTex = New Point(PosTex.X + SizeCh.Width, PosTex.Y)
 
             Cnt += 1
@@ -836,14 +839,16 @@ Module Utility
             Case "VoiceMail" : TxtNot = (SystemState.MessagingVoiceMailTotalUnread)
             Case "Mail" : TxtNot = (SystemState.MessagingTotalEmailUnread)
             Case "Calendar"
-                WriteShadowText(g, Format(Now, "dddd").ToLower, _
-                    New Font(FontName, TextSizeCalTop - IIf(BtnPush, TextSizeCalTop * 0.2, 0), FontStyle.Bold), _
-                    TextColorCalTop, TextColorCalTop, Rect.Left + Rect.Width \ 2, Rect.Top + 16 / DimScale, _
-                    0, 0, "Center", "Center")
+                Using FntCalTop As New Font(FontName, TextSizeCalTop - IIf(BtnPush, TextSizeCalTop * 0.2, 0), FontStyle.Bold), _
+                      FntCalCenter As New Font(FontName, TextSizeCalCenter - IIf(BtnPush, TextSizeCalCenter * 0.2, 0), FontStyle.Bold)
+                    WriteShadowText(g, Format(Now, "dddd").ToLower, FntCalTop, _
+                        TextColorCalTop, TextColorCalTop, Rect.Left + Rect.Width \ 2, Rect.Top + 16 / DimScale, _
+                        0, 0, "Center", "Center")
 
-                WriteShadowText(g, Now.Day, New Font(FontName, TextSizeCalCenter - IIf(BtnPush, TextSizeCalCenter * 0.2, 0), FontStyle.Bold), _
-                   TextColorCalCenter, TextColorCalCenter, Rect.Left + Rect.Width \ 2, Rect.Top + 10 / DimScale + Rect.Height \ 2, _
-                   0, 0, "Center", "Center")
+                    WriteShadowText(g, Now.Day, FntCalCenter, _
+                       TextColorCalCenter, TextColorCalCenter, Rect.Left + Rect.Width \ 2, Rect.Top + 10 / DimScale + Rect.Height \ 2, _
+                       0, 0, "Center", "Center")
+                End Using
 
                 TxtNot = CType(Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\System\State\Appointments\List", "Count", 0), String)
                 ' If the appointment count is 0 or missing, a non-empty next-appointment subject

@@ -156,6 +156,7 @@ Public Class drateTix
             g.FillRectangle(IIf(Config.MenuPushed2, Config.brsSteelBlue, Config.brsBlack), Config.MenuRect2)
             Utility.WriteShadowText(g, Config.MenuTxt1, FntMenu, Config.brsWhite, Config.brsGray, Config.MenuRect1, 0, CInt(2 / Config.DimScale), "Center", "Center")
             Utility.WriteShadowText(g, Config.MenuTxt2, FntMenu, Config.brsWhite, Config.brsGray, Config.MenuRect2, 0, CInt(2 / Config.DimScale), "Center", "Center")
+            FntMenu.Dispose()
 
             If Config.OpenAnim AndAlso Not AnimRect.IsEmpty Then g.FillRectangle(Config.OpenAnimColor, AnimRect)
         End Using
