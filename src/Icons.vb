@@ -98,9 +98,9 @@ Partial Public Class Icons
         Dim TextString As String
         Dim TextSize As Size
 
-        Dim iconaeliminare As drateTix2Library.MyIcon = Config.SettingsOps.Icons.Item(NIcon)
+        Dim iconadadisegnare As drateTix2Library.MyIcon = Config.SettingsOps.Icons.Item(NIcon)
 
-        With iconaeliminare
+        With iconadadisegnare
 
             Utility.DestroyBmp(.BitmapName)
 
@@ -352,7 +352,7 @@ Partial Public Class Icons
             With iconadadisegnare
 
                 Dim RectIcon As Rectangle = .Position
-                Dim DrawNotify As Boolean = False
+                Dim SmallIcons As Boolean = False
 
                 ' In move mode each icon eases its MovePosition toward a target, moving at
                 ' AnimationsSpeed/1.2 per frame. Icons between the dragged icon and the hovered
@@ -360,25 +360,25 @@ Partial Public Class Icons
                 ' one icon space. All other icons ease back to their own Position.
                 If MoveActive Then
                     Dim Offset As New Point
-                    Dim oo As Int32 = Config.AnimationsSpeed / 1.2
+                    Dim MoveSpeed As Int32 = Config.AnimationsSpeed / 1.2
                     If MoveIcon <> -1 And MoveOverIcon <> -1 Then
                         If i < MoveIcon And i >= MoveOverIcon And MoveIcon > MoveOverIcon Then 'destra
                             If i = IconEnd Then
-                                Offset = Utility.SlideTo(New Point(.MovePosition.X, .MovePosition.Y), New Point(m_Position.Width + SpaceForIcon.Width, .MovePosition.Y), oo)
+                                Offset = Utility.SlideTo(New Point(.MovePosition.X, .MovePosition.Y), New Point(m_Position.Width + SpaceForIcon.Width, .MovePosition.Y), MoveSpeed)
                             Else
-                                Offset = Utility.SlideTo(New Point(.MovePosition.X, .MovePosition.Y), New Point(Config.SettingsOps.Icons(i + 1).Position.X, Config.SettingsOps.Icons(i + 1).Position.Y), oo)
+                                Offset = Utility.SlideTo(New Point(.MovePosition.X, .MovePosition.Y), New Point(Config.SettingsOps.Icons(i + 1).Position.X, Config.SettingsOps.Icons(i + 1).Position.Y), MoveSpeed)
                             End If
                         ElseIf i > MoveIcon And i <= MoveOverIcon And MoveIcon < MoveOverIcon Then 'sinistra
                             If i = IconStart Then
-                                Offset = Utility.SlideTo(New Point(.MovePosition.X, .MovePosition.Y), New Point(-SpaceForIcon.Width, .MovePosition.Y), oo)
+                                Offset = Utility.SlideTo(New Point(.MovePosition.X, .MovePosition.Y), New Point(-SpaceForIcon.Width, .MovePosition.Y), MoveSpeed)
                             Else
-                                Offset = Utility.SlideTo(New Point(.MovePosition.X, .MovePosition.Y), New Point(Config.SettingsOps.Icons.Item(i - 1).Position.X, Config.SettingsOps.Icons.Item(i - 1).Position.Y), oo)
+                                Offset = Utility.SlideTo(New Point(.MovePosition.X, .MovePosition.Y), New Point(Config.SettingsOps.Icons.Item(i - 1).Position.X, Config.SettingsOps.Icons.Item(i - 1).Position.Y), MoveSpeed)
                             End If
                         Else
-                            Offset = Utility.SlideTo(New Point(.MovePosition.X, .MovePosition.Y), New Point(.Position.X, .Position.Y), oo)
+                            Offset = Utility.SlideTo(New Point(.MovePosition.X, .MovePosition.Y), New Point(.Position.X, .Position.Y), MoveSpeed)
                         End If
                     Else
-                        Offset = Utility.SlideTo(New Point(.MovePosition.X, .MovePosition.Y), .Position.Location, oo)
+                        Offset = Utility.SlideTo(New Point(.MovePosition.X, .MovePosition.Y), .Position.Location, MoveSpeed)
                     End If
                     .MovePosition = New Rectangle(.MovePosition.X + Offset.X, .MovePosition.Y + Offset.Y, .MovePosition.Width, .MovePosition.Height)
                     RectIcon = .MovePosition
@@ -404,7 +404,7 @@ Partial Public Class Icons
                     ' has a link, and no menu or mode is active.
                     If Config.PushIcons AndAlso IconClicked >= 0 AndAlso IconClicked = i AndAlso .Link <> String.Empty AndAlso Not ShowMenu AndAlso Not AddActive AndAlso Not EditActive AndAlso Not MoveActive AndAlso Not DelActive Then
                         RectIcon.Inflate(-RectIcon.Width * 0.1, -RectIcon.Height * 0.1)
-                        DrawNotify = True
+                        SmallIcons = True
                     End If
 
                     If .BitmapImage Is Nothing Then
@@ -422,7 +422,7 @@ Partial Public Class Icons
                         Config.ia.SetColorKey(.TraspColor, .TraspColor)
                         g.DrawImage(.BitmapImage, RectIcon, 0, 0, .BitmapImage.Width, .BitmapImage.Height, GraphicsUnit.Pixel, Config.ia)
                     End If
-                    Utility.DrawNotify(g, .Type, RectIcon, DrawNotify)
+                    Utility.DrawNotify(g, .Type, RectIcon, SmallIcons)
 
                     If EditActive Then
                         Dim RectEditIcon As New Rectangle(RectIcon.Left + ((RectIcon.Width - EditIcon.Width) \ 2), RectIcon.Top + ((RectIcon.Height - EditIcon.Height) \ 2), EditIcon.Width, EditIcon.Height)
