@@ -294,7 +294,6 @@ Partial Public Class Icons
             g.DrawImage(BackIconsText, RectBackIconsText, 0, 0, BackIconsText.Width, BackIconsText.Height, GraphicsUnit.Pixel, Config.ia)
 
             Dim LblTxt As String = "Open Menu and start using drateTix"
-            Dim LblSize1 As Size = g.MeasureString(LblTxt, FntIcon).ToSize
             Utility.WriteTextLights(g, LblTxt, FntIcon, New Point(50 / Config.DimScale, RectBackIconsText.Top + (6 / Config.DimScale)), NoIconsLettAct, 2)
         End If
 
