@@ -408,7 +408,7 @@ Public Class ScrollList
                             ' ShowExts is searched for the lowercase extension as a substring, so
                             ' ".jpg.png" shows "A.JPG". An empty ShowExts shows every file. Files
                             ' without an extension are never listed.
-                            If ShowExts = String.Empty = True Or ShowExts.IndexOf(System.IO.Path.GetExtension(Fil).ToLower) >= 0 Then
+                            If ShowExts = String.Empty Or ShowExts.IndexOf(System.IO.Path.GetExtension(Fil).ToLower) >= 0 Then
                                 Dim m As New MyFile(2, Fil)
                                 SetIcon(m)
                                 ListRows.Add("2|" & Fil, m)
@@ -419,7 +419,7 @@ Public Class ScrollList
                     Dim FilesList As String() = System.IO.Directory.GetFiles(PathFiles)
                     For Each Fil As String In FilesList
                         If System.IO.Path.GetExtension(Fil) <> String.Empty Then
-                            If ShowExts = String.Empty = True Or ShowExts.IndexOf(System.IO.Path.GetExtension(Fil).ToLower) >= 0 Then
+                            If ShowExts = String.Empty Or ShowExts.IndexOf(System.IO.Path.GetExtension(Fil).ToLower) >= 0 Then
                                 Dim m As New MyFile(2, Fil.Replace("\/", "\").Replace("/", "\"))
                                 SetIcon(m)
                                 ListRows.Add("2|" & Fil, m)
@@ -572,7 +572,7 @@ Public Class ScrollList
                 ' Momentum loses a tenth per tick through integer division. A speed of 95 adds 86
                 ' to DestYList on this tick, then 78, and so on. Below 10 the step is 0 and the
                 ' motion stops.
-                Dim Range As Integer = Math.Abs(CLng(MouseMovedPosY)) \ 2 \ 5
+                Dim Range As Integer = Math.Abs(CLng(MouseMovedPosY)) \ 10
                 If Range = 0 Then
                     MouseMovedPosY = 0
                 ElseIf MouseMovedPosY > 0 Then

@@ -170,7 +170,7 @@ Module Utility
         Dim hWnd As IntPtr
         hWnd = GetForegroundWindow()
 
-        If Not (hWnd.Equals(IntPtr.Zero) = True) Then
+        If Not (hWnd.Equals(IntPtr.Zero)) Then
 
             If visible Then
                 Return SHFullScreen(hWnd, SHFS_SHOWSIPBUTTON)
